@@ -112,7 +112,7 @@ Public Class formSettings
             listboxSettings.Items.Clear()
             listboxSettings.SelectedIndex = -1
             For Each getSubFolders In arrayDirectories
-                listboxSettings.Items.Add(getSubFolders)
+                listboxSettings.Items.Add(getSubFolders.Name)
                 ' The check below compares this count with Nothing, which for an Integer is 0. A
                 ' missing, unreadable or empty TC Settings folder therefore takes the "none found"
                 ' branch.
@@ -327,7 +327,7 @@ Public Class formSettings
         'Copy file to TC2000v7/TeleChart folder
         Try
             My.Computer.FileSystem.CopyFile(String.Format("{0}\flags.cus", workingRestoreFolder), _
-                                                 (String.Format("{0}\User\flags.cus", formMain.ropPathTeleChartFolder, True, True)))
+                                                 (String.Format("{0}\User\flags.cus", formMain.ropPathTeleChartFolder)), True)
         Catch ex As System.IO.FileNotFoundException
             formMain.subDebugLog(ex.Message & " - " & ex.ToString)
         End Try
