@@ -115,6 +115,8 @@ Public MustInherit Class ProgramInThisProcess
             openForm.Close()
             openForm.Dispose()
         Next
+        'Lets the closed windows leave the display before another program's windows are clicked
+        Application.DoEvents()
     End Sub
 
 End Class
