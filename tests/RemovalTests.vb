@@ -107,7 +107,7 @@ Public Class RemovalTests
     Private Const Uninstall64 As String = "SOFTWARE\Wow6432Node\Microsoft\Windows\CurrentVersion\Uninstall\"
     Private Const Guid As String = "{8F899627-1EA1-484D-91EA-7B22C05358DB}"
 
-    'Remove, confirm, then answer the rename prompt (if any) and the download prompt
+    'Remove, confirm, then answer the download prompt at the end
     Private Shared Sub subRemove(ByVal child As ChildProgram, ByVal downloadKeys As String)
         child.subClick("^Remove TC2000v7")
         child.subAnswer("^Confirm Removal$", "Return")
