@@ -136,6 +136,27 @@ Public Class SettingsTests
     End Sub
 
     <Fact>
+    Public Sub Restore_OverAFolderThatCannotBeDeleted_OverwritesItsFilesAndCompletes()
+        funcMakeBackup("01-02-2026_0900", True)
+        Dim locked As String = Path.Combine(UserFolder, "Data", "CustTemplates")
+        'Its files can still be written, but none can be deleted
+        funcRun("chattr", "+i """ & locked & """")
+        Assert.Contains("i", funcRun("lsattr", "-d """ & locked & """").Split(" "c)(0))
+        Try
+            Dim settings As TC_Remover.formSettings = funcOpenSettings()
+            Using answers As New MessageBoxAnswers("Yes", "OK")
+                settings.buttonRestore.PerformClick()
+                Assert.Equal({"Confirm Restore of Settings", "Restore Complete"}, answers.Captions)
+            End Using
+        Finally
+            funcRun("chattr", "-i """ & locked & """")
+        End Try
+
+        Assert.Equal("CustTemplates backed up", File.ReadAllText(Path.Combine(locked, "a.txt")))
+        Assert.Equal("Scans backed up", File.ReadAllText(Path.Combine(UserFolder, "Data", "Scans", "a.txt")))
+    End Sub
+
+    <Fact>
     Public Sub Delete_RemovesTheSelectedBackupAndRelists()
         Dim kept As String = funcMakeBackup("01-02-2026_0900", True)
         Dim deleted As String = funcMakeBackup("01-03-2026_0900", True)
