@@ -601,10 +601,10 @@ Public Class formMain
             Dim iFSFKEY As FileStream = Nothing
             Try
                 iFSFKEY = New FileStream _
-                        (BackupSettingsFolder & "\FKeyRegSettings.txt", FileMode.OpenOrCreate, FileAccess.Write)
+                        (BackupSettingsFolder & "\FKeyRegSettings.txt", FileMode.Create, FileAccess.Write)
             Catch ex As Exception
                 subDebugLog(ex.Message & " - " & ex.ToString)
-                'Do nothing
+                Exit Sub
             End Try
 
             Dim iSWFKey As StreamWriter = Nothing

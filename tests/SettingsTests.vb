@@ -97,6 +97,21 @@ Public Class SettingsTests
     End Sub
 
     <Fact>
+    Public Sub Backup_WhenTheBackupFolderCannotBeMade_LogsItAndShowsTheSettingsAgain()
+        Dim settings As TC_Remover.formSettings = funcOpenSettings()
+        'Files in the way of this minute's and the next minute's backup folder
+        For minutes As Integer = 0 To 1
+            File.WriteAllText(Path.Combine(SettingsFolder, String.Format("{0:MM-dd-yyyy_HHmm}", DateTime.Now.AddMinutes(minutes))), "")
+        Next
+        Using answers As New MessageBoxAnswers("OK")
+            settings.buttonBackup.PerformClick()
+        End Using
+
+        Assert.True(settings.Visible)
+        Assert.Contains("FKeyRegSettings.txt", LogText)
+    End Sub
+
+    <Fact>
     Public Sub Restore_ReplacesDataFoldersFlagsAndFunctionKeysFromTheSelectedBackup()
         funcMakeBackup("01-02-2026_0900", True)
         Directory.CreateDirectory(Path.Combine(SettingsFolder, "01-03-2026_0900"))
