@@ -848,28 +848,28 @@ Public Class formMain
         End Try
 
         Try
-            ' The ".." climbs from the common application data folder to its parent before Start
-            ' Menu is appended. E.g. "C:\Documents and Settings\All Users\Application Data" leads
-            ' to "C:\Documents and Settings\All Users\Start Menu\Programs".
+            ' The all users Start Menu Programs folder, e.g. "C:\Documents and Settings\All
+            ' Users\Start Menu\Programs", or "C:\ProgramData\Microsoft\Windows\Start Menu\Programs"
+            ' from Vista on.
             My.Computer.FileSystem.DeleteDirectory _
-                (Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData) _
-                 & "\..\Start Menu\Programs\Normerio Brothers Inc", _
+                (Environment.GetFolderPath(Environment.SpecialFolder.CommonPrograms) _
+                 & "\Normerio Brothers Inc", _
                                                     UIOption.OnlyErrorDialogs, RecycleOption.SendToRecycleBin)
         Catch ex As Exception
             subDebugLog(ex.Message & " - " & ex.ToString)
         End Try
 
         Try
-            My.Computer.FileSystem.DeleteFile(Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData) _
-                  & "\..\Start Menu\Programs\Normerio Brothers\TeleChart.lnk")
+            My.Computer.FileSystem.DeleteFile(Environment.GetFolderPath(Environment.SpecialFolder.CommonPrograms) _
+                  & "\Normerio Brothers\TeleChart.lnk")
         Catch ex As Exception
             subDebugLog(ex.Message & " - " & ex.ToString)
         End Try
 
         Try
 
-            My.Computer.FileSystem.DeleteFile(Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData) _
-                         & "\..\Start Menu\Programs\Normerio Brothers\TeleChart Version Upgrade.lnk")
+            My.Computer.FileSystem.DeleteFile(Environment.GetFolderPath(Environment.SpecialFolder.CommonPrograms) _
+                         & "\Normerio Brothers\TeleChart Version Upgrade.lnk")
         Catch ex As Exception
             subDebugLog(ex.Message & " - " & ex.ToString)
         End Try
