@@ -221,9 +221,11 @@ Public Class formMain
 
         ' The only test is whether HKCU\SOFTWARE\Wow6432Node can be opened. The result picks which
         ' Uninstall branch under HKLM is deleted.
-        If funcOpenRegCUKey("SOFTWARE\Wow6432Node\") Is Nothing Then
+        Dim keyWow6432Node As RegistryKey = funcOpenRegCUKey("SOFTWARE\Wow6432Node\")
+        If keyWow6432Node Is Nothing Then
             Return False
         Else
+            keyWow6432Node.Close()
             Return True
         End If
 
