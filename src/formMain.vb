@@ -74,15 +74,15 @@ Public Class formMain
     Public ReadOnly Property ropPathTeleChartFolder() As String
         Get
 
-            Dim ExePathTeleChart As String = ropPathTCUserFolder
+            Dim TCUserPath As String = ropPathTCUserFolder
 
-            If ExePathTeleChart Is Nothing Then
+            If TCUserPath Is Nothing Then
                 Return Nothing
             End If
         
-            Dim VTPDirectory As New System.IO.DirectoryInfo(ExePathTeleChart)
-            If VTPDirectory.Exists Then
-                Return VTPDirectory.Parent.FullName
+            Dim TCUserDirectory As New System.IO.DirectoryInfo(TCUserPath)
+            If TCUserDirectory.Exists Then
+                Return TCUserDirectory.Parent.FullName
             Else
                 Return Nothing
             End If
