@@ -583,11 +583,8 @@ Public Class formMain
                 Exit Sub
             End Try
 
-            Dim FKeyArray As New System.Collections.ArrayList(FKeyValues)
-
-
             Dim SB As New System.Text.StringBuilder()
-            For Each value As String In FKeyArray
+            For Each value As String In FKeyValues
                 Try
                     ' One line per value: the name, a tab, then the value. A value that fails to
                     ' read is logged and left out.
@@ -885,13 +882,10 @@ Public Class formMain
         formProgressBar.Close()
 
         'Prompt For download of newest version
-        Dim GotoWebPageNewTC As Boolean = If _
-            (MsgBox("Removal of TC2000v7/TeleChart complete. Would you like to go to the Normerio" _
+        ' Both branches finish with End, so the process terminates here whatever the answer.
+        If MsgBox("Removal of TC2000v7/TeleChart complete. Would you like to go to the Normerio" _
                 & " website now to install TC2000 Version 7 (formally TeleChart 2007) again?", _
-                MsgBoxStyle.YesNo, "TC Removal Complete") = MsgBoxResult.Yes, True, False)
-
-         ' Both branches finish with End, so the process terminates here whatever the answer.
-         If GotoWebPageNewTC = True Then
+                MsgBoxStyle.YesNo, "TC Removal Complete") = MsgBoxResult.Yes Then
 
             Try
                 Process.Start _
