@@ -349,7 +349,7 @@ Public Class formSettings
             While Not IsNothing(regFKeys)
                 ' Each line must be "name<TAB>value". Hashtable.Add throws on a duplicate name,
                 ' and a line without a tab has no second element.
-                Dim arrayFKeys() As String = regFKeys.Split(Chr(9))
+                Dim arrayFKeys() As String = regFKeys.Split(ControlChars.Tab)
                 htFKey.Add(arrayFKeys(0), arrayFKeys(1))
                 regFKeys = rdrFKeys.ReadLine()
             End While
