@@ -86,8 +86,7 @@ Public Class formSettings
     ''' </summary>
     Private Function funcMakeRegKey(ByVal makeKey As String) As Microsoft.Win32.RegistryKey
         'FUNC: Make sub registry key
-        Dim funcSubKey As Microsoft.Win32.RegistryKey = My.Computer.Registry.CurrentUser.CreateSubKey(makeKey)
-        Return funcSubKey
+        Return My.Computer.Registry.CurrentUser.CreateSubKey(makeKey)
     End Function
 
     ''' <summary>
@@ -370,12 +369,8 @@ Public Class formSettings
             ' Hashtable order is unspecified. That is harmless because registry values are looked
             ' up by name.
             Dim FKeysEnum As IDictionaryEnumerator = htFKey.GetEnumerator()
-            Dim tempKey As String
-            Dim tempValue As String
             While FKeysEnum.MoveNext
-                tempKey = FKeysEnum.Key.ToString
-                tempValue = FKeysEnum.Value.ToString
-                regTemp.SetValue(tempKey, tempValue)
+                regTemp.SetValue(FKeysEnum.Key.ToString, FKeysEnum.Value.ToString)
             End While
             regTemp.Close()
         End If
