@@ -170,7 +170,7 @@ Public Class formSettings
         Try
             ' A failure here is logged and the remaining items are still restored.
             My.Computer.FileSystem.CopyDirectory(String.Format("{0}\WLDefs", workingRestoreFolder), _
-                                                 (String.Format("{0}\User\Data\WLDefs", formMain.ropPathTeleChartFolder)), True)
+                                                 String.Format("{0}\User\Data\WLDefs", formMain.ropPathTeleChartFolder), True)
         Catch ex As Exception
             formMain.subDebugLog(ex.Message & " - " & ex.ToString)
         End Try
@@ -191,7 +191,7 @@ Public Class formSettings
             ' Only DirectoryNotFoundException is caught, so a backup lacking this folder is logged
             ' and skipped. Other copy errors leave this method.
             My.Computer.FileSystem.CopyDirectory(String.Format("{0}\CustTemplates", workingRestoreFolder), _
-                                                 (String.Format("{0}\User\Data\CustTemplates", formMain.ropPathTeleChartFolder)), True)
+                                                 String.Format("{0}\User\Data\CustTemplates", formMain.ropPathTeleChartFolder), True)
         Catch ex As System.IO.DirectoryNotFoundException
             formMain.subDebugLog(ex.Message & " - " & ex.ToString)
         End Try
@@ -210,7 +210,7 @@ Public Class formSettings
         'Copy directory to TC2000v7/TeleChart folder
         Try
             My.Computer.FileSystem.CopyDirectory(String.Format("{0}\PersonalNotes", workingRestoreFolder), _
-                                                 (String.Format("{0}\User\Data\PersonalNotes", formMain.ropPathTeleChartFolder)), True)
+                                                 String.Format("{0}\User\Data\PersonalNotes", formMain.ropPathTeleChartFolder), True)
         Catch ex As System.IO.DirectoryNotFoundException
             formMain.subDebugLog(ex.Message & " - " & ex.ToString)
         End Try
@@ -229,7 +229,7 @@ Public Class formSettings
         'Copy directory to TC2000v7/TeleChart folder
         Try
             My.Computer.FileSystem.CopyDirectory(String.Format("{0}\Layouts", workingRestoreFolder), _
-                                                 (String.Format("{0}\User\Data\Layouts", formMain.ropPathTeleChartFolder)), True)
+                                                 String.Format("{0}\User\Data\Layouts", formMain.ropPathTeleChartFolder), True)
         Catch ex As System.IO.DirectoryNotFoundException
             formMain.subDebugLog(ex.Message & " - " & ex.ToString)
         End Try
@@ -248,7 +248,7 @@ Public Class formSettings
         'Copy directory to TC2000v7/TeleChart folder
         Try
             My.Computer.FileSystem.CopyDirectory(String.Format("{0}\Trendlines", workingRestoreFolder), _
-                                                 (String.Format("{0}\User\Data\Trendlines", formMain.ropPathTeleChartFolder)), True)
+                                                 String.Format("{0}\User\Data\Trendlines", formMain.ropPathTeleChartFolder), True)
         Catch ex As System.IO.DirectoryNotFoundException
             formMain.subDebugLog(ex.Message & " - " & ex.ToString)
         End Try
@@ -267,7 +267,7 @@ Public Class formSettings
         'Copy directory to TC2000v7/TeleChart folder
         Try
             My.Computer.FileSystem.CopyDirectory(String.Format("{0}\UserLists", workingRestoreFolder), _
-                                                 (String.Format("{0}\User\Data\UserLists", formMain.ropPathTeleChartFolder)), True)
+                                                 String.Format("{0}\User\Data\UserLists", formMain.ropPathTeleChartFolder), True)
         Catch ex As System.IO.DirectoryNotFoundException
             formMain.subDebugLog(ex.Message & " - " & ex.ToString)
         End Try
@@ -286,7 +286,7 @@ Public Class formSettings
         'Copy directory to TC2000v7/TeleChart folder
         Try
             My.Computer.FileSystem.CopyDirectory(String.Format("{0}\UserCritData", workingRestoreFolder), _
-                                                 (String.Format("{0}\User\Data\UserCritData", formMain.ropPathTeleChartFolder)), True)
+                                                 String.Format("{0}\User\Data\UserCritData", formMain.ropPathTeleChartFolder), True)
         Catch ex As System.IO.DirectoryNotFoundException
             formMain.subDebugLog(ex.Message & " - " & ex.ToString)
         End Try
@@ -305,7 +305,7 @@ Public Class formSettings
         'Copy directory to TC2000v7/TeleChart folder
         Try
             My.Computer.FileSystem.CopyDirectory(String.Format("{0}\Scans", workingRestoreFolder), _
-                                                 (String.Format("{0}\User\Data\Scans", formMain.ropPathTeleChartFolder)), True)
+                                                 String.Format("{0}\User\Data\Scans", formMain.ropPathTeleChartFolder), True)
         Catch ex As System.IO.DirectoryNotFoundException
             formMain.subDebugLog(ex.Message & " - " & ex.ToString)
         End Try
@@ -326,7 +326,7 @@ Public Class formSettings
         'Copy file to TC2000v7/TeleChart folder
         Try
             My.Computer.FileSystem.CopyFile(String.Format("{0}\flags.cus", workingRestoreFolder), _
-                                                 (String.Format("{0}\User\flags.cus", formMain.ropPathTeleChartFolder)), True)
+                                                 String.Format("{0}\User\flags.cus", formMain.ropPathTeleChartFolder), True)
         Catch ex As System.IO.FileNotFoundException
             formMain.subDebugLog(ex.Message & " - " & ex.ToString)
         End Try
