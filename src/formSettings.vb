@@ -50,7 +50,7 @@ Public Class formSettings
                     ' With nothing selected the path ends at "TC Settings\" itself, so the whole
                     ' backup root goes to the recycle bin. After OK, control still falls through
                     ' to the confirmation below.
-                    My.Computer.FileSystem.DeleteDirectory(formMain.ropPathDesktopFolder & "\TC Settings\" & listboxSettings.Text, _
+                    My.Computer.FileSystem.DeleteDirectory(formMain.ropDesktopSettingsFolder & "\" & listboxSettings.Text, _
                                                             FileIO.UIOption.OnlyErrorDialogs, FileIO.RecycleOption.SendToRecycleBin)
                 Catch ex As Exception
                     formMain.subDebugLog(ex.Message & " - " & ex.ToString)
@@ -62,7 +62,7 @@ Public Class formSettings
 
         If MsgBox("Are you sure you wish to delete the selected settings?", MsgBoxStyle.YesNo, "Confirm Deletion") = MsgBoxResult.Yes Then
             Try
-                My.Computer.FileSystem.DeleteDirectory(formMain.ropPathDesktopFolder & "\TC Settings\" & listboxSettings.Text, _
+                My.Computer.FileSystem.DeleteDirectory(formMain.ropDesktopSettingsFolder & "\" & listboxSettings.Text, _
                                                         FileIO.UIOption.OnlyErrorDialogs, FileIO.RecycleOption.SendToRecycleBin)
             Catch ex As Exception
                 formMain.subDebugLog(ex.Message & " - " & ex.ToString)
@@ -102,7 +102,7 @@ Public Class formSettings
         Dim getDirCount As Integer = 0
 
         listboxSettings.Items.Clear()
-        Dim getDirectories As New IO.DirectoryInfo(formMain.ropPathDesktopFolder & "\TC Settings")
+        Dim getDirectories As New IO.DirectoryInfo(formMain.ropDesktopSettingsFolder)
         Dim getSubFolders As IO.DirectoryInfo
         Try
             ' GetDirectories throws if TC Settings does not exist. The empty Catch leaves the
@@ -146,8 +146,6 @@ Public Class formSettings
         ' key step. Adding a step means raising Maximum.
         formProgressBar.ProgressBar1.Maximum = 10
         formProgressBar.ProgressBar1.Step = 1
-        ' The list is read from ropPathDesktopFolder\TC Settings, so this folder must point to the
-        ' same place.
         Dim workingRestoreFolder As String = formMain.ropDesktopSettingsFolder & "\" & listboxSettings.SelectedItem.ToString
 
         '//Restore watchlist tabs
