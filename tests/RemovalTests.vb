@@ -72,7 +72,7 @@ Friend Class ChildProgram
 
     Friend Function funcFindWindow(ByVal pattern As String) As String
         For tries As Integer = 1 To 300
-            Dim found As String = funcRun("xdotool", "search --onlyvisible --name '" & pattern & "'").Split(ChrW(10))(0).Trim()
+            Dim found As String = funcRun("xdotool", "search --onlyvisible --name '" & pattern & "'").Split(ControlChars.Lf)(0).Trim()
             If found <> "" Then Return found
             Threading.Thread.Sleep(100)
         Next
